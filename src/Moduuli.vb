@@ -1056,7 +1056,7 @@ ByVal Tapa As Integer, Optional ByVal Eka As Boolean = False _
             MuunnaLukuKirjaimiksi = " "                                 'Tarkistetaanettäei ole negatiivinen !
             Exit Function
         End If
-        While Luku > (Aakkosia - 1)
+        While Luku > Aakkosia
             MuunnaLukuKirjaimiksi = AakkosetString(Luku Mod Aakkosia) & MuunnaLukuKirjaimiksi
             Luku = Int(Luku / Aakkosia)
         End While
