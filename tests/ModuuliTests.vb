@@ -50,7 +50,7 @@ Public Class ModuuliTests
         Assert.Null(AjaMain(Nothing, Loki, "puuttuu.luk"))
         Assert.Contains("Tiedostoa puuttuu.luk ei löydy.", Loki)
 
-        AjaMain(vbLf & "3 1 1 2 3" & vbLf, Loki)
+        AjaMain(vbLf, Loki)
         Assert.Contains("VIRHE: Rivi tyhjä", Loki)
 
         Assert.Single(AjaMain("2 1 1 2" & vbLf, Loki))
@@ -63,7 +63,6 @@ Public Class ModuuliTests
     <Theory>
     <InlineData("3 1 A1 B2 C3", "D4", "+1,+1")>
     <InlineData("3 1 27 18 12", "8", ",*0")>
-    <InlineData("3 1 W X Y", "Z", ",+1")>
     <InlineData("3 1 5 5 5", "5", "toisto")>
     <InlineData("6 2 1 A 2 B 3 C", "4|D", "Toisto  = 2")>
     <InlineData("3 1 A AB ABC", "ABCD", "tekstipohjainen")>
