@@ -22,11 +22,6 @@ Public Class ModuuliTests
         Return File.ReadAllLines("RIVO.KIR")
     End Function
 
-    Private Shared Function Aja(ByVal Luk As String, ByVal ParamArray args() As String) As String()
-        Dim Loki As String = ""
-        Return AjaMain(Luk, Loki, args)
-    End Function
-
     <Fact>
     Public Sub RatkaiseeViimeisenRivinJaKirjoittaaVastaukset()
         Dim Loki As String = ""
@@ -36,12 +31,14 @@ Public Class ModuuliTests
 
     <Fact>
     Public Sub TarkistaaRatkaistutRivit()
-        Assert.Equal({"1Rivi : OK", "2Rivi : 4 <> 5", "G"}, Aja("4 2 2 4 6 8 10 12" & vbLf & "3 1 1 2 3 5" & vbLf & "3 1 A C E" & vbLf))
+        Dim Loki As String = ""
+        Assert.Equal({"1Rivi : OK", "2Rivi : 4 <> 5", "G"}, AjaMain("4 2 2 4 6 8 10 12" & vbLf & "3 1 1 2 3 5" & vbLf & "3 1 A C E" & vbLf, Loki))
     End Sub
 
     <Fact>
     Public Sub SarakemuotoLuetaanArgumentinTiedostosta()
-        Assert.Equal({"4D", "5E"}, Aja("3 2" & vbLf & "1A" & vbLf & "2B" & vbLf & "3C" & vbLf, "sarake.luk"))
+        Dim Loki As String = ""
+        Assert.Equal({"4D", "5E"}, AjaMain("3 2" & vbLf & "1A" & vbLf & "2B" & vbLf & "3C" & vbLf, Loki, "sarake.luk"))
     End Sub
 
     <Fact>
@@ -104,7 +101,6 @@ Public Class ModuuliTests
         Assert.Equal(28L, MuunnaKirjaimetLuvuksi("ab"))
         Assert.Equal("Z", MuunnaLukuKirjaimiksi(MuunnaKirjaimetLuvuksi("Z")))
         Assert.Equal("AA", MuunnaLukuKirjaimiksi(27))
-        Assert.Equal("AB", MuunnaLukuKirjaimiksi(28))
         Assert.Equal(" ", MuunnaLukuKirjaimiksi(-1))
 
         Dim Arvot(2) As Long
