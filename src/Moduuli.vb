@@ -267,9 +267,9 @@ Public Module Moduuli
             Sarja.Jasen(Sarja.JaseniaLaskettu).Luvut(index).Kirjaimia = Sarja.Jasen(Sarja.JaseniaLaskettu - 1).Luvut(index).Kirjaimia
             If Not Sarja.Jasen(Sarja.JaseniaLaskettu - 1).Luvut(index).Yhteenlasku = Nulli Then Sarja.Jasen(Sarja.JaseniaLaskettu).Luvut(index).Arvo = Sarja.Jasen(Sarja.JaseniaLaskettu - 1).Luvut(index).Arvo + Sarja.Jasen(Sarja.JaseniaLaskettu - 1).Luvut(index).Yhteenlasku
             ' When both an additive and a multiplicative step survive, this overwrites the sum, so
-            ' multiplication wins. CInt rounds the product with ties to even, so 12 * (2/3)
+            ' multiplication wins. CLng rounds the product with ties to even, so 12 * (2/3)
             ' becomes 8.
-            If Not Sarja.Jasen(Sarja.JaseniaLaskettu - 1).Luvut(index).Kertolasku = Nulli Then Sarja.Jasen(Sarja.JaseniaLaskettu).Luvut(index).Arvo = CInt(Sarja.Jasen(Sarja.JaseniaLaskettu - 1).Luvut(index).Arvo * Sarja.Jasen(Sarja.JaseniaLaskettu - 1).Luvut(index).Kertolasku)
+            If Not Sarja.Jasen(Sarja.JaseniaLaskettu - 1).Luvut(index).Kertolasku = Nulli Then Sarja.Jasen(Sarja.JaseniaLaskettu).Luvut(index).Arvo = CLng(Sarja.Jasen(Sarja.JaseniaLaskettu - 1).Luvut(index).Arvo * Sarja.Jasen(Sarja.JaseniaLaskettu - 1).Luvut(index).Kertolasku)
         Next
 
         'Kokeillaan onko luvuissa muutosta
@@ -900,7 +900,7 @@ ByVal Tapa As Integer, Optional ByVal Eka As Boolean = False _
         For ir = 1 To Merkkijono.Length - 1
             If Not (tyyppi = Char.IsNumber(Merkkijono, ir)) Then
                 If tyyppi Then
-                    ErotetutLuvut.Luvut(Laskuri).Arvo = CInt(Val(Merkkijono.Substring(MerkkijonoPontti, ir - MerkkijonoPontti)))
+                    ErotetutLuvut.Luvut(Laskuri).Arvo = CLng(Val(Merkkijono.Substring(MerkkijonoPontti, ir - MerkkijonoPontti)))
                     tyyppi = False
                 Else
                     ErotetutLuvut.Luvut(Laskuri).Arvo = MuunnaKirjaimetLuvuksi(Merkkijono.Substring(MerkkijonoPontti, ir - MerkkijonoPontti))
@@ -915,7 +915,7 @@ ByVal Tapa As Integer, Optional ByVal Eka As Boolean = False _
         Next
         ' After the loop ir equals Merkkijono.Length, so the final substring runs to the end.
         If tyyppi Then
-            ErotetutLuvut.Luvut(Laskuri).Arvo = CInt(Val(Merkkijono.Substring(MerkkijonoPontti, ir - MerkkijonoPontti)))
+            ErotetutLuvut.Luvut(Laskuri).Arvo = CLng(Val(Merkkijono.Substring(MerkkijonoPontti, ir - MerkkijonoPontti)))
         Else
             ErotetutLuvut.Luvut(Laskuri).Arvo = MuunnaKirjaimetLuvuksi(Merkkijono.Substring(MerkkijonoPontti, ir - MerkkijonoPontti))
             ErotetutLuvut.Luvut(Laskuri).Kirjaimia = True
@@ -1049,16 +1049,17 @@ ByVal Tapa As Integer, Optional ByVal Eka As Boolean = False _
 
     'Muuttaa luvun kirjainmerkeiksi eli käänteinen MuunnaKirjaimetLuvuksi
     Public Function MuunnaLukuKirjaimiksi(ByVal Luku As Long) As String
-        ' Digits are taken from AakkosetString by zero-based index. 28 gives 28 Mod 26 = 2 ("B"),
-        ' then Int(28/26) = 1 ("A"), so "AB"; 27 gives "AA". Negative input gives a single space.
+        ' Digits run from A=1 to Z=26, taken from AakkosetString by index. 28 gives
+        ' (28 - 1) Mod 26 + 1 = 2 ("B"), then Int(27/26) = 1 ("A"), so "AB"; 27 gives "AA" and 52
+        ' gives "AZ". Negative input gives a single space.
         MuunnaLukuKirjaimiksi = ""
         If Luku < 0 Then
             MuunnaLukuKirjaimiksi = " "                                 'Tarkistetaanettäei ole negatiivinen !
             Exit Function
         End If
         While Luku > Aakkosia
-            MuunnaLukuKirjaimiksi = AakkosetString(Luku Mod Aakkosia) & MuunnaLukuKirjaimiksi
-            Luku = Int(Luku / Aakkosia)
+            MuunnaLukuKirjaimiksi = AakkosetString((Luku - 1) Mod Aakkosia + 1) & MuunnaLukuKirjaimiksi
+            Luku = Int((Luku - 1) / Aakkosia)
         End While
         MuunnaLukuKirjaimiksi = AakkosetString(Luku) & MuunnaLukuKirjaimiksi
 

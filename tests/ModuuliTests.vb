@@ -101,6 +101,7 @@ Public Class ModuuliTests
         Assert.Equal(28L, MuunnaKirjaimetLuvuksi("ab"))
         Assert.Equal("Z", MuunnaLukuKirjaimiksi(MuunnaKirjaimetLuvuksi("Z")))
         Assert.Equal("AA", MuunnaLukuKirjaimiksi(27))
+        Assert.Equal("AZ", MuunnaLukuKirjaimiksi(MuunnaKirjaimetLuvuksi("AZ")))
         Assert.Equal(" ", MuunnaLukuKirjaimiksi(-1))
 
         Dim Arvot(2) As Long
