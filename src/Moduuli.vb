@@ -59,27 +59,27 @@ Public Module Moduuli
         Dim ConsoliinAlkuAika As Long
         Dim Rivi As Integer
 
-        Dim TiedostoluU, TiedostoKiR As String
-        TiedostoluU = Ohjelmanimi & ".LUK"
-        TiedostoKiR = Ohjelmanimi & ".KIR"
+        Dim TiedostoLuk, TiedostoKir As String
+        TiedostoLuk = Ohjelmanimi & ".LUK"
+        TiedostoKir = Ohjelmanimi & ".KIR"
         Rivi = 1
         KirjoitaConsoliin("Ohjelma " & Ohjelmanimi & " käynnistetty.")
         KirjoitaConsoliin("Komentojono " & Environment.CommandLine)
         KirjoitaConsoliin("Argumentteja = " & CStr(args.Length))
         If args.Length > 0 Then
             KirjoitaConsoliin("Argumentti1 = " & args(0))
-            TiedostoluU = Trim(args(0))
+            TiedostoLuk = Trim(args(0))
         End If
         KirjoitaConsoliin("Suoritushakemisto " & Environment.CurrentDirectory)
-        KirjoitaConsoliin("Lukutiedosto " & TiedostoluU)
-        KirjoitaConsoliin("Kirjotustiedosto " & TiedostoKiR)
+        KirjoitaConsoliin("Lukutiedosto " & TiedostoLuk)
+        KirjoitaConsoliin("Kirjotustiedosto " & TiedostoKir)
         KirjoitaConsoliin("")
 
         ' LueTiedosto sets Rivi to 0 when the file is missing or no further puzzle line follows,
         ' which ends the loop.
         While Rivi > 0
             ConsoliinAlkuAika = Environment.TickCount
-            LueTiedosto(TiedostoluU, JasenetS, Jasenia, JaseniaAnnettu, Rivi)
+            LueTiedosto(TiedostoLuk, JasenetS, Jasenia, JaseniaAnnettu, Rivi)
             ' These checks only log. KaikkiSarja and JasenetS hold indices 0 to SarjanMaxPituus.
             If Jasenia + JaseniaAnnettu > SarjanMaxPituus Then KirjoitaConsoliin("VIRHE: Sääntörike, sarjan maxpituus")
             If Jasenia < 3 Then KirjoitaConsoliin("VIRHE: Sääntörike, jäsenten lukumäärä")
@@ -170,16 +170,16 @@ Public Module Moduuli
                 For Yrite = Jasenia To SarjanPituus - 1
                     If KaikkiSarja(Yrite) <> JasenetS(Yrite) Then
                         ' LueTiedosto already advanced Rivi, so Rivi - 1 is the line just read.
-                        KirjoitaTiedostoDebug(TiedostoKiR, CStr(Rivi - 1) & "Rivi : " & KaikkiSarja(Yrite) & " <> " & JasenetS(Yrite))
+                        KirjoitaTiedostoDebug(TiedostoKir, CStr(Rivi - 1) & "Rivi : " & KaikkiSarja(Yrite) & " <> " & JasenetS(Yrite))
                         ' Nulli marks a mismatch; a loop that runs out leaves Yrite at
                         ' SarjanPituus.
                         Yrite = Nulli
                         Exit For
                     End If
                 Next
-                If Yrite <> Nulli Then KirjoitaTiedostoDebug(TiedostoKiR, CStr(Rivi - 1) & "Rivi : OK")
+                If Yrite <> Nulli Then KirjoitaTiedostoDebug(TiedostoKir, CStr(Rivi - 1) & "Rivi : OK")
             Else
-                KirjoitaTiedosto(TiedostoKiR, KaikkiSarja, Jasenia, SarjanPituus)
+                KirjoitaTiedosto(TiedostoKir, KaikkiSarja, Jasenia, SarjanPituus)
             End If
 
             ' Only solved series update the timing.
