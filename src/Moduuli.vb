@@ -343,33 +343,33 @@ Public Module Moduuli
         If Not Sarja.RatkaisuOK Then
             ' The bound 1000 is not the real limit. Each loop stops at the first Tapa whose probe
             ' on "A" returns "Null", which is what a Tapa without a Case gives.
-            For ZXYQ = 0 To 1000
-                Dim MerkkijonoUrut As String = TapaHaeJono("A", ZXYQ, True)
-                If MerkkijonoUrut = "Null" Then Exit For
-                For ZXYQ1 = 0 To 1000
-                    MerkkijonoUrut = TapaMuutaJono("A", ZXYQ1, True)
-                    If MerkkijonoUrut = "Null" Then Exit For
-                    For ZXYQ2 = 0 To 1000
-                        MerkkijonoUrut = TapaLisaaJono("A", "A", ZXYQ2, True)
-                        If MerkkijonoUrut = "Null" Then Exit For
-                        For ZXYQ3 = 0 To 1000
-                            MerkkijonoUrut = TapaMuutaJono("A", ZXYQ3, True)
-                            If MerkkijonoUrut = "Null" Then Exit For
+            For HaeTapa = 0 To 1000
+                Dim Ehdokas As String = TapaHaeJono("A", HaeTapa, True)
+                If Ehdokas = "Null" Then Exit For
+                For MuutaTapa = 0 To 1000
+                    Ehdokas = TapaMuutaJono("A", MuutaTapa, True)
+                    If Ehdokas = "Null" Then Exit For
+                    For LisaaTapa = 0 To 1000
+                        Ehdokas = TapaLisaaJono("A", "A", LisaaTapa, True)
+                        If Ehdokas = "Null" Then Exit For
+                        For KohdeTapa = 0 To 1000
+                            Ehdokas = TapaMuutaJono("A", KohdeTapa, True)
+                            If Ehdokas = "Null" Then Exit For
                             ' With Eka = True these calls zero the TapaLisaa and TapaHae counters;
                             ' the TapaMuuta counter was zeroed by the probe just above. Positional
                             ' Tapa values therefore start from the first member for every
                             ' candidate.
-                            MerkkijonoUrut = TapaLisaaJono("A", "A", 0, True)
-                            MerkkijonoUrut = TapaHaeJono("A", 0, True)
+                            Ehdokas = TapaLisaaJono("A", "A", 0, True)
+                            Ehdokas = TapaHaeJono("A", 0, True)
                             ' Fewer than three members gives no second transition to confirm a
                             ' rule, so the search stops.
                             If 1 > Sarja.JaseniaLaskettu - 2 Then Exit For
                             For ir = 0 To Sarja.JaseniaLaskettu - 2
-                                MerkkijonoUrut = TapaHaeJono(Sarja.Jasen(ir).Merkkijono, ZXYQ, False)
-                                MerkkijonoUrut = TapaMuutaJono(MerkkijonoUrut, ZXYQ1, False)
-                                MerkkijonoUrut = TapaLisaaJono(MerkkijonoUrut, TapaMuutaJono(Sarja.Jasen(ir).Merkkijono, ZXYQ3, False), ZXYQ2, False)
+                                Ehdokas = TapaHaeJono(Sarja.Jasen(ir).Merkkijono, HaeTapa, False)
+                                Ehdokas = TapaMuutaJono(Ehdokas, MuutaTapa, False)
+                                Ehdokas = TapaLisaaJono(Ehdokas, TapaMuutaJono(Sarja.Jasen(ir).Merkkijono, KohdeTapa, False), LisaaTapa, False)
 
-                                If Not (MerkkijonoUrut = Sarja.Jasen(ir + 1).Merkkijono) Then
+                                If Not (Ehdokas = Sarja.Jasen(ir + 1).Merkkijono) Then
                                     ' Nulli marks a failed candidate. A loop that runs out leaves
                                     ' ir at JaseniaLaskettu - 1, so the two cannot be confused.
                                     ir = Nulli
@@ -380,18 +380,18 @@ Public Module Moduuli
                                 ' The rule found is applied to the last member to give the answer.
                                 ' The stateful counters continue from the check loop rather than
                                 ' restarting.
-                                MerkkijonoUrut = TapaHaeJono(Sarja.Jasen(Sarja.JaseniaLaskettu - 1).Merkkijono, ZXYQ, False)
-                                MerkkijonoUrut = TapaMuutaJono(MerkkijonoUrut, ZXYQ1, False)
-                                MerkkijonoUrut = TapaLisaaJono(MerkkijonoUrut, TapaMuutaJono(Sarja.Jasen(Sarja.JaseniaLaskettu - 1).Merkkijono, ZXYQ3, False), ZXYQ2, False)
-                                Sarja.Jasen(Sarja.JaseniaLaskettu).Merkkijono = MerkkijonoUrut
+                                Ehdokas = TapaHaeJono(Sarja.Jasen(Sarja.JaseniaLaskettu - 1).Merkkijono, HaeTapa, False)
+                                Ehdokas = TapaMuutaJono(Ehdokas, MuutaTapa, False)
+                                Ehdokas = TapaLisaaJono(Ehdokas, TapaMuutaJono(Sarja.Jasen(Sarja.JaseniaLaskettu - 1).Merkkijono, KohdeTapa, False), LisaaTapa, False)
+                                Sarja.Jasen(Sarja.JaseniaLaskettu).Merkkijono = Ehdokas
                                 Sarja.RatkaisuOK = True
-                                Ratkaisu = "  Ratkaisu = tekstipohjainen   ZXYQ=" & ZXYQ & " " & ZXYQ1 & " " & ZXYQ2 & " " & ZXYQ3
+                                Ratkaisu = "  Ratkaisu = tekstipohjainen   ZXYQ=" & HaeTapa & " " & MuutaTapa & " " & LisaaTapa & " " & KohdeTapa
                                 KirjoitaConsoliin(Ratkaisu)
                                 ' Setting the outer counters to 1000 ends each outer loop at its
                                 ' next Next; Exit For only leaves the innermost loop.
-                                ZXYQ = 1000
-                                ZXYQ1 = 1000
-                                ZXYQ2 = 1000
+                                HaeTapa = 1000
+                                MuutaTapa = 1000
+                                LisaaTapa = 1000
                                 Exit For
                             End If
                         Next
