@@ -895,29 +895,29 @@ ByVal Tapa As Integer, Optional ByVal Eka As Boolean = False _
         End If
 
         'Erotetaanlukujen määrä ja luvut
-        Dim MerkkijonoPontti As Integer
+        Dim OsanAlku As Integer
 
         For ir = 1 To Merkkijono.Length - 1
             If Not (tyyppi = Char.IsNumber(Merkkijono, ir)) Then
                 If tyyppi Then
-                    ErotetutLuvut.Luvut(Laskuri).Arvo = CLng(Val(Merkkijono.Substring(MerkkijonoPontti, ir - MerkkijonoPontti)))
+                    ErotetutLuvut.Luvut(Laskuri).Arvo = CLng(Val(Merkkijono.Substring(OsanAlku, ir - OsanAlku)))
                     tyyppi = False
                 Else
-                    ErotetutLuvut.Luvut(Laskuri).Arvo = MuunnaKirjaimetLuvuksi(Merkkijono.Substring(MerkkijonoPontti, ir - MerkkijonoPontti))
+                    ErotetutLuvut.Luvut(Laskuri).Arvo = MuunnaKirjaimetLuvuksi(Merkkijono.Substring(OsanAlku, ir - OsanAlku))
                     ' Kirjaimia is only ever set, never cleared; the caller's fresh Luvut array
                     ' supplies the False default.
                     ErotetutLuvut.Luvut(Laskuri).Kirjaimia = True
                     tyyppi = True
                 End If
                 Laskuri = Laskuri + 1
-                MerkkijonoPontti = ir
+                OsanAlku = ir
             End If
         Next
         ' After the loop ir equals Merkkijono.Length, so the final substring runs to the end.
         If tyyppi Then
-            ErotetutLuvut.Luvut(Laskuri).Arvo = CLng(Val(Merkkijono.Substring(MerkkijonoPontti, ir - MerkkijonoPontti)))
+            ErotetutLuvut.Luvut(Laskuri).Arvo = CLng(Val(Merkkijono.Substring(OsanAlku, ir - OsanAlku)))
         Else
-            ErotetutLuvut.Luvut(Laskuri).Arvo = MuunnaKirjaimetLuvuksi(Merkkijono.Substring(MerkkijonoPontti, ir - MerkkijonoPontti))
+            ErotetutLuvut.Luvut(Laskuri).Arvo = MuunnaKirjaimetLuvuksi(Merkkijono.Substring(OsanAlku, ir - OsanAlku))
             ErotetutLuvut.Luvut(Laskuri).Kirjaimia = True
         End If
         ErotetutLuvut.Lukuja = Laskuri + 1
